@@ -47,10 +47,11 @@ Public Class UserMemoryAccess
         Using oStream As New IO.FileStream(IO.Path.Combine(Me.Connection.sFolder, "memory"), IO.FileMode.OpenOrCreate)
             oStream.Position = uAddress
             oStream.Write(auData, 0, auData.Length)
+            If Not bVerify Then Return
             oStream.Position = uAddress
             Dim auRead(auData.Length - 1) As Byte
             oStream.Read(auRead, 0, auRead.Length)
-            If bVerify And Not auRead.SequenceEqual(auData) Then Throw New IO.IOException("Verify failed")
+            If Not auRead.SequenceEqual(auData) Then Throw New IO.IOException("Verify failed")
         End Using
     End Sub
 End Class
