@@ -43,10 +43,10 @@ Friend Class ReadSerialNumberClass
     Dim m_sGuid As String
     Dim bCallback As ThreadCallback
 
-    Public Sub New(ByVal _auSerialNumber() As Byte, ByVal _m_sConnectionParameter As String, ByVal _m_sGuid As String, ByVal _bCallback As ThreadCallback)
+    Public Sub New(ByVal _auSerialNumber() As Byte, ByVal _sConnectionParameter As String, ByVal _sGuid As String, ByVal _bCallback As ThreadCallback)
         Me.auSerialNumber = _auSerialNumber
-        Me.m_sConnectionParameter = _m_sConnectionParameter
-        Me.m_sGuid = _m_sGuid
+        Me.m_sConnectionParameter = _sConnectionParameter
+        Me.m_sGuid = _sGuid
         Me.bCallback = _bCallback
     End Sub
 
