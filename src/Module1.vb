@@ -51,7 +51,7 @@ Friend Class ReadSerialNumberClass
     End Sub
 
     Public Sub Read()
-        Dim oCOinstance
+        Dim oIndividualAddress
         Dim ClassCreatorObj As ClassCreator
         Dim ConnectionObj As ConnectionObject
 
@@ -80,7 +80,7 @@ Friend Class ReadSerialNumberClass
                 NetworkManagementObj.Connection = ConnectionObj
 
                 Try
-                    oCOinstance = Me.NetworkManagementObj.IndividualAddressReadBySerialNumber(Me.auSerialNumber)
+                    oIndividualAddress = Me.NetworkManagementObj.IndividualAddressReadBySerialNumber(Me.auSerialNumber)
                 Catch ex As Exception
                     ' Kein Konnektor vorhanden
                 End Try
@@ -94,7 +94,7 @@ Friend Class ReadSerialNumberClass
 
             ' Nach Aufruf von IndividualAddressReadBySerialNumber
             ' muss immer IsNothing(..) geprüft werden
-        Loop Until Not IsNothing(oCOinstance) Or IsArray(oCOinstance)
+        Loop Until Not IsNothing(oIndividualAddress) Or IsArray(oIndividualAddress)
 
 #If LOCAL <> 1 Then
         ConnectionObj.Mode = ConnectionMode.Disconnect
